@@ -780,6 +780,24 @@ errHandler:
         GetShortName = Left(sShortPathName, lRetVal)
     End Function
 
+    ' FUNCTION:    CreateExcelAppInstance
+    '
+    ' PURPOSE:
+    '   This function starts Excel into oXL and hands its workbook closing to the form
+    '
+    ' RETURNED: True if Excel was started, False otherwise
+    '
+    Public Function CreateExcelAppInstance() As Boolean
+        On Error GoTo errHandler
+        oXL = CreateObject("Excel.Application")
+        AddHandler oXL.WorkbookBeforeClose, AddressOf frmInterface.AppEvent_WorkbookBeforeClose
+        CreateExcelAppInstance = True
+        Exit Function
+errHandler:
+        MsgBox("Could not start Microsoft Excel", MsgBoxStyle.Critical, "Excel Error")
+        CreateExcelAppInstance = False
+    End Function
+
     ' FUNCTION:    IsXLCVErr
     '
     ' PURPOSE:
