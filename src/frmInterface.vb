@@ -819,7 +819,7 @@ L0:
                                     inputSheet.Cells(startStreamRow + i, startStreamCol + 1 + esmCurrCol).Value = number
 
                                 Else
-                                    inputSheet.Cells(startStreamRow + i, startStreamCol + 1 + esmCurrCol).Value = slotDataList(1).Substring(37) 'remove "<ERROR : No algorithm found to convert from" from string
+                                    inputSheet.Cells(startStreamRow + i, startStreamCol + 1 + esmCurrCol).Value = slotDataList(1).Substring(43) 'remove "<ERROR : No algorithm found to convert from" from string
                                 End If
                                 If UBound(slotDataList) >= 2 Then
                                     If Trim(slotDataList(2)) <> "" And Len(Trim(slotDataList(2))) > 0 Then
@@ -890,7 +890,7 @@ L0:
                                     inputSheet.Cells(startStreamRow + i, startStreamCol + 1 + esmCurrCol).Value = number
 
                                 Else
-                                    inputSheet.Cells(startStreamRow + i, startStreamCol + 1 + esmCurrCol).Value = slotDataList(1).Substring(37) 'remove "<ERROR : No algorithm found to convert from" from string
+                                    inputSheet.Cells(startStreamRow + i, startStreamCol + 1 + esmCurrCol).Value = slotDataList(1).Substring(43) 'remove "<ERROR : No algorithm found to convert from" from string
                                 End If
 
                                 If UBound(slotDataList) >= 2 Then
