@@ -403,7 +403,7 @@ Module modCommon
         ii = initRowPos
         ' Counting stops at the first empty or error cell, so the block must be contiguous. Rows
         ' below a gap are ignored.
-        While (workingSheet.Cells(ii, initColPos).Value <> "" And Not IsXLCVErr(workingSheet.Cells(ii, initColPos).Value))
+        While (Not IsXLCVErr(workingSheet.Cells(ii, initColPos).Value) AndAlso workingSheet.Cells(ii, initColPos).Value <> "")
             rowSpaces = rowSpaces + 1
             ii = ii + 1
         End While
