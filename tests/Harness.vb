@@ -85,7 +85,9 @@ Public Class Sample
         Next
         Dim program = Start("mono", String.Join(" ", {Path.Combine(exeDir, "RENTAREN.Tests.exe")}.Concat(steps).Select(Function(s) """" & s & """")))
         Dim output = program.StandardOutput.ReadToEndAsync()
+        Dim errors = program.StandardError.ReadToEndAsync()
         If Not program.WaitForExit(120000) Then program.Kill()
+        If program.ExitCode <> 0 Then Throw New Exception("The program ended with " & program.ExitCode & ": " & errors.Result)
         Answered.Clear()
         For Each waiter In waiters
             If waiter.Value.WaitForExit(2000) AndAlso waiter.Value.ExitCode = 0 Then Answered.Add(waiter.Key)
@@ -99,7 +101,7 @@ Public Class Sample
     End Function
 
     Private Function Start(file As String, args As String) As Process
-        Dim info As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Work}
+        Dim info As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = file = "mono", .WorkingDirectory = Work}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("APICustomModelsDir") = Path.Combine(Root, "templates")
         info.EnvironmentVariables("ClipboardDir") = Work
