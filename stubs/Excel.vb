@@ -103,8 +103,8 @@ Namespace Microsoft.Office.Interop.Excel
             Cells = xl
         End Sub
 
-        ' As Excel gives it: Nothing for an empty cell, Double, String, Boolean, Date, and an
-        ' Integer error code for a cell that holds an error. A formula gives what it computes.
+        ' As Excel gives it: Nothing for an empty cell, a Double, a String, and an Integer error code
+        ' for a cell that holds an error. A formula gives what it computes.
         Public Property Value As Object
             Get
                 Dim v As XLCellValue = Cells.FirstCell().Value
@@ -112,9 +112,7 @@ Namespace Microsoft.Office.Interop.Excel
                     Case XLDataType.Blank : Return Nothing
                     Case XLDataType.Number : Return v.GetNumber()
                     Case XLDataType.Text : Return v.GetText()
-                    Case XLDataType.Boolean : Return v.GetBoolean()
                     Case XLDataType.Error : Return CInt(v.GetError())
-                    Case XLDataType.DateTime : Return v.GetDateTime()
                     Case Else : Return v.ToString()
                 End Select
             End Get
@@ -124,10 +122,6 @@ Namespace Microsoft.Office.Interop.Excel
                         cell.Clear(XLClearOptions.Contents)
                     ElseIf TypeOf value Is String Then
                         cell.Value = CStr(value)
-                    ElseIf TypeOf value Is Boolean Then
-                        cell.Value = CBool(value)
-                    ElseIf TypeOf value Is Date Then
-                        cell.Value = CDate(value)
                     Else
                         cell.Value = CDbl(value)
                     End If
