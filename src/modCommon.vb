@@ -677,10 +677,10 @@ errHandler:
         Next
         ' The list is split on the same comma used to build it, so the entry count equals the
         ' match count only when no name contains a comma.
-        getNodeList = Split(szList, ",")
+        getNodeList = If(szList = "", New String() {}, Split(szList, ","))
         Exit Function
 errHandler:
-        getNodeList = Split("", ",")
+        getNodeList = New String() {}
     End Function
 
 

@@ -75,18 +75,21 @@ Public Class Sample
     End Function
 
     ' Runs the program with these steps; each answer is "Title=Button" for a message box it shows,
-    ' which clicks that button, or "Title=xdotool command" with %w for that window.
+    ' which clicks that button of that box, or "Title=xdotool command" with %w for that window. An
+    ' answer counts only when a window with that very title appeared and was answered.
     Public Function Run(steps() As String, ParamArray answers() As String) As Dictionary(Of String, String)
         Dim waiters As New Dictionary(Of String, Process)
         For Each answer In answers
             Dim parts() As String = answer.Split(New Char() {"="c}, 2)
-            Dim action As String = If(parts(1).Contains(" "), parts(1), "mousemove --window $(xdotool search --name '^" & parts(1) & "$' | head -1) 5 5 click 1")
-            waiters(parts(0)) = Start("bash", "-c ""id=$(timeout 60 xdotool search --sync --name '^" & parts(0) & "$' | head -1) && sleep 0.5 && xdotool " & action.Replace("%w", "--window $id") & """")
+            Dim action As String = If(parts(1).Contains(" "), "xdotool " & parts(1).Replace("%w", "--window $id"),
+                "b=$(xwininfo -tree -id $id | grep -m1 -F '""" & parts(1) & """:' | awk '{print $1}') && [ -n ""$b"" ] && xdotool mousemove --window $b 5 5 click 1")
+            Dim script As String = "id=$(timeout 60 xdotool search --sync --name '^" & parts(0) & "$' | head -1); [ -n ""$id"" ] && sleep 0.5 && " & action
+            waiters(parts(0)) = Start("bash", "-c """ & script.Replace("""", "\""") & """")
         Next
         Dim program = Start("mono", String.Join(" ", {Path.Combine(exeDir, "RENTAREN.Tests.exe")}.Concat(steps).Select(Function(s) """" & s & """")))
         Dim output = program.StandardOutput.ReadToEndAsync()
         Dim errors = program.StandardError.ReadToEndAsync()
-        If Not program.WaitForExit(120000) Then program.Kill()
+        If Not program.WaitForExit(120000) Then program.Kill() : program.WaitForExit()
         If program.ExitCode <> 0 Then Throw New Exception("The program ended with " & program.ExitCode & ": " & errors.Result)
         Answered.Clear()
         For Each waiter In waiters

@@ -88,9 +88,11 @@ Public Class Rules
         Assert.Equal({"Open Project Error"}, data.Answered)
 
         data.CustomModel("Native")
+        Dim project As String = File.ReadAllText(data.ProjectFile)
         Dim state = data.Run({}, "Custom Model=OK")
         Assert.Equal({"Custom Model"}, data.Answered)
         Assert.Equal("False", state("run"))
+        Assert.Equal(project, File.ReadAllText(data.ProjectFile))
     End Sub
 
     <Fact> Public Sub RunWithATemplateThatDoesNotExistIsReported()
