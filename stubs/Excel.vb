@@ -31,8 +31,12 @@ Namespace Microsoft.Office.Interop.Excel
             app = owner
         End Sub
 
+        ' Formula cells keep the results stored at the last save until computed again; computed
+        ' once here, they then follow the cells that they read, as in Excel.
         Public Function Open(path As String) As Workbook
-            Dim wb As New Workbook(app, New XLWorkbook(path))
+            Dim xl As New XLWorkbook(path)
+            xl.RecalculateAllFormulas()
+            Dim wb As New Workbook(app, xl)
             app.OpenBooks.Add(wb)
             Return wb
         End Function
