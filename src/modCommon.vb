@@ -509,13 +509,13 @@ Module modCommon
         Dim ls As Integer 'length of s
 
         ls = Len(s)
-        ' The scan runs right to left so the last backslash is found. For example,
-        ' "C:\data\model.xml" gives "C:\data", with no trailing backslash.
+        ' The scan runs right to left so the last backslash or slash is found. For example,
+        ' "C:\data\model.xml" gives "C:\data", and "/data/model.xml" gives "/data", with no trailing separator.
         For i = ls To 1 Step -1
-            If Mid(s, i, 1) = "\" Then Exit For
+            If Mid(s, i, 1) = "\" Or Mid(s, i, 1) = "/" Then Exit For
         Next
 
-        ' With no backslash, or only one in the first position, the fallback "c:\" is returned.
+        ' With no separator, or only one in the first position, the fallback "c:\" is returned.
         ' Unlike the normal result, it ends in a backslash.
         If i > 1 Then
             PathOf = Left(s, i - 1)

@@ -29,7 +29,7 @@ Public Class Jobs
         Dim other As String = Path.Combine(data.Root, "other")
         Directory.CreateDirectory(other)
         File.Copy(Path.Combine(data.Root, "templates", Sample.Template), Path.Combine(other, "mine.xlsx"))
-        state = data.Run({"browse"}, "Select Custom Model File=type %w '" & other.Replace("/", "\") & "\mine.xlsx' && xdotool key %w Return")
+        state = data.Run({"browse"}, "Select Custom Model File=type %w '" & Path.Combine(other, "mine.xlsx") & "' && xdotool key %w Return")
         Assert.Equal("mine.xlsx", state("list"))
         Assert.Equal("mine.xlsx", state("selected"))
         Assert.Equal("True", state("run"))
