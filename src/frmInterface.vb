@@ -82,6 +82,7 @@ Partial Friend Class frmInterface
                 If currentProductName <> productName And productName <> "" Then
                     keyLocal.SetValue("Current Product", productName)
                 End If
+                keyLocal.Close()
                 keyLocal = Nothing
             End If
         Catch ex As Exception
@@ -346,6 +347,7 @@ L0:
             xmltr.Read()
             root = xmltr.LocalName
         Loop
+        xmltr.Close()
 
         ' ECMMap maps a component name to a dictionary of SizeSelection value to ShowExcel text.
         ECMMap = New Dictionary(Of String, Dictionary(Of String, String))
@@ -507,7 +509,7 @@ L0:
                 If Me.Visible Then
                     'shows the GUI if we are in native mode or (if we are creating a new component or updating one that has ShowExcel flag = TRUE)
                     If ModeName <> "Native" Then
-                        If ECMMap.ContainsKey(EquipName) And (ECMMap.Item(EquipName))(CustomModelName) = "True" Then
+                        If ECMMap.ContainsKey(EquipName) AndAlso (ECMMap.Item(EquipName))(CustomModelName) = "True" Then
                             oXL.Visible = True
                             Me.Activate()
                         End If
@@ -847,7 +849,7 @@ L0:
             numStreams = numStreams + strmObjs.Count
         End If
 
-        If numStreams > 0 Then
+        If Not strmObjs Is Nothing Then
             For Each strmObj In strmObjs
                 haveStreamObj = (strmObj.Open(strmObj.ObjectName, ICAPICOM.icObjectClassType.icClassStreamUser, Proj) <> 0)
                 If Not haveStreamObj Then haveStreamObj = (strmObj.Open(strmObj.ObjectName, ICAPICOM.icObjectClassType.icClassStreamSimulator, Proj) <> 0)
@@ -1188,7 +1190,7 @@ L0:
 
         With icObjCpy
             l_Ok = (.Open(objectName, ICAPICOM.icObjectClassType.icClassProjectComponent, Proj) <> 0)
-            If Not l_Ok Then l_Ok = (.Open(msg, ICAPICOM.icObjectClassType.icClassEMLComponent, icObj) <> 0)
+            If Not l_Ok Then l_Ok = (.Open(objectName, ICAPICOM.icObjectClassType.icClassEMLComponent, Proj) <> 0)
 
             If l_Ok Then
                 If icObjCpy.ObjectName = objectName Then
@@ -1211,7 +1213,7 @@ L0:
                     icObjCpy.Commit()
                 End If
             Else
-                MsgBox("Could not update project component: " & msg, MsgBoxStyle.Critical, "Update Project Component")
+                MsgBox("Could not update project component: " & objectName, MsgBoxStyle.Critical, "Update Project Component")
                 bErrors = True
             End If
         End With
@@ -1327,7 +1329,7 @@ L0:
                 End If
             End If
         Else
-            MsgBox("Could not update project component: " & msg, MsgBoxStyle.Critical, "Update Project Component")
+            MsgBox("Could not update project component: " & objectName, MsgBoxStyle.Critical, "Update Project Component")
             bErrors = True
         End If
     End Sub
@@ -1718,7 +1720,7 @@ L0:
                 lbCustomModels.Items.Add(temp)
                 Do
                     temp = Dir$()
-                    If temp IsNot Nothing Then
+                    If temp <> "" Then
                         lbCustomModels.Items.Add(temp)
                     Else
                         temp = ""

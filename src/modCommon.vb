@@ -211,7 +211,7 @@ Module modCommon
         bFoundSlot = False
         Dim objSlot As ICAPICOM.Slot
         ' The new Slot is replaced by the lookup below. Unit conversion further down calls objSlot
-        ' directly whenever szSlotUnit is not empty.
+        ' whenever the slot was found and szSlotUnit is not empty.
         objSlot = New ICAPICOM.Slot
         Dim objSlotList As Object
         Dim listItem As Object
@@ -235,7 +235,7 @@ Module modCommon
                         Next
                         ' Items are joined with commas and the trailing comma removed. For
                         ' example, items 3 and 4 give "3,4," and then "3,4".
-                        If vallist.Length > 2 Then
+                        If vallist.Length > 1 Then
                             szSlotValue = vallist.Substring(0, vallist.Length - 1)
                         End If
 
@@ -258,7 +258,7 @@ Module modCommon
             End If
         End If
         ' If necessary convert units to desired.
-        If szSlotUnit <> "" Then
+        If bFoundSlot And szSlotUnit <> "" Then
             szSlotValue = objSlot.ValueInUnits(szSlotUnit)
             szSlotUnit = szSlotUnit
         End If

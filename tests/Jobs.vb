@@ -1,5 +1,6 @@
 ' One test a job of the program, each run as the program starts itself on its own copy of the sample.
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 Public Class Jobs
@@ -49,6 +50,9 @@ Public Class Jobs
         Assert.Equal({110.0, 95.0}, {cell("C71"), cell("C72")})
         Assert.Equal({"Suction line", "Discharge line", 4.0, 45.0}, {cell("C100"), cell("D100"), cell("C101"), cell("D102")})
         Assert.Equal({65.0, 0.7}, {cell("C140"), cell("C141")})
+
+        data.CustomModel("Edit", "Name=""" & Pump & """")
+        Assert.Equal("True", data.Run({pick, "run"})("apply"))
     End Sub
 
     <Fact> Public Sub ApplyWritesTheOutputSheetBackIntoTheProject()
@@ -61,6 +65,11 @@ Public Class Jobs
         Assert.Equal("10", data.Slot("Drain line", "Length"))
         Assert.Equal("20", data.Slot("S1", "Pressure"))
         Assert.Equal("70", data.Slot("S2", "Pressure"))
+
+        Dim project As String = File.ReadAllText(data.ProjectFile).Replace("<ProjectComponent ObjectName=""" & Pump & """", "<EMLComponent ObjectName=""" & Pump & """")
+        File.WriteAllText(data.ProjectFile, New Regex("</ProjectComponent>").Replace(project, "</EMLComponent>", 1))
+        data.Run({pick, "run", "cell:C6=150", "apply"}, "Update Project Component=OK")
+        Assert.Equal("160", data.Slot(Pump, "Design temperature"))
     End Sub
 
     <Fact> Public Sub OkAppliesAndClosesCancelLeavesTheProject()

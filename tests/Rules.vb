@@ -11,17 +11,19 @@ Public Class Rules
 
     <Fact> Public Sub GetSlotInfoReadsEachKindOfSlot()
         Environment.SetEnvironmentVariable("ProjectsDir", Path.Combine(data.Root, "projects"))
+        File.WriteAllText(data.ProjectFile, File.ReadAllText(data.ProjectFile).Replace("<Slot Name=""Material"" Value=""SS316"" />", "<Slot Name=""Seals""><Item>2</Item></Slot><Slot Name=""Material"" Value=""SS316"" />"))
         Dim proj As New ICAPICOM.Project
         proj.Open(New ICAPICOM.System, "Sample", "Base")
         Dim pump As New ICAPICOM.ICObject
         pump.Open("ProjComponent:P-101", ICAPICOM.icObjectClassType.icClassProjectComponent, proj)
         Assert.Equal({"Nozzle sizes", "3,4", ""}, GetSlotInfo(pump, "Nozzle sizes", ""))
+        Assert.Equal({"Seals", "2", ""}, GetSlotInfo(pump, "Seals", ""))
         Assert.Equal({"Driver power", "15", "HP"}, GetSlotInfo(pump, "Driver power", ""))
         Assert.Equal({"Design temperature", "120", "DEG F"}, GetSlotInfo(pump, "Design temperature", "DEG C"))
         Assert.Equal({"Material", "SS316", ""}, GetSlotInfo(pump, "Material", ""))
         Assert.Equal({"Material", "<ERROR : No algorithm found to convert from  to KG>", "KG"}, GetSlotInfo(pump, "Material", "KG"))
         Assert.Equal({"Number of identical items", "1", ""}, GetSlotInfo(pump, "Number of identical items", ""))
-        Assert.True(GetSlotInfo(pump, "Spare", "").All(Function(s) s = ""))
+        Assert.True(GetSlotInfo(pump, "Spare", "DEG F").All(Function(s) s = ""))
     End Sub
 
     ' Names in B5:B9 and values in C5:C9, as a sheet of the template would have them.
