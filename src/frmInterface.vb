@@ -1183,9 +1183,7 @@ L0:
         'COL C CONTAINS UNITS
         Dim i As Integer
         Dim l_Ok As Boolean
-        Dim icObj As ICAPICOM.ICObject = New ICAPICOM.ICObject
         Dim icObjCpy As ICAPICOM.ICObject
-        Dim msg As String = ""
         icObjCpy = New ICAPICOM.ICObject
 
         With icObjCpy
@@ -1299,7 +1297,6 @@ L0:
         Dim l_Ok As Boolean
         Dim cBulkItemType As ICAPICOM.icObjectClassType
         Dim instBulkItemObj As ICAPICOM.ICObject
-        Dim msg As String = ""
         cBulkItemType = ICAPICOM.icObjectClassType.icClassInstallBulkAdjustment
         instBulkItemObj = New ICAPICOM.ICObject
         Dim instBulkItemCpyObj As ICAPICOM.ICObject = New ICAPICOM.ICObject
