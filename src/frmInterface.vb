@@ -376,7 +376,7 @@ L0:
                 Dim eStr As String = xmlDOM.Item(I).SelectSingleNode("@ShowExcel").InnerText
                 ' Relies on EquipmentList holding the components in the same order as xmlDOM.
                 Dim modName As String = EquipmentList(I)
-                Dim modValue As New Dictionary(Of String, String)
+                Dim modValue As Dictionary(Of String, String)
                 If Not ECMMap.ContainsKey(modName) Then
                     modValue = New Dictionary(Of String, String)
                     modValue.Add(xStr, eStr)
@@ -763,7 +763,7 @@ L0:
         Dim i As Integer
         Dim slotDataList() As String
         Dim strmObjs As ICAPICOM.ICObjects
-        Dim strmObj As ICAPICOM.ICObject = New ICAPICOM.ICObject
+        Dim strmObj As ICAPICOM.ICObject
         Dim haveStreamObj As Boolean
 
         strmObjs = component.ConnectedObjects(ICAPICOM.icTypeConnection.icConnectionStream, ICAPICOM.icDirection.icIN)
@@ -1240,7 +1240,6 @@ L0:
                     l_Ok = (icObj.Open(compName, ICAPICOM.icObjectClassType.icClassProjectComponent, icCompObj) <> 0)
                     If l_Ok Then
                         'get associated connection streams
-                        connObj = New ICAPICOM.ICObject
                         colIcObjs = New ICAPICOM.ICObjects
                         AssignConnectionStreams(colIcObjs, icObj)
 
@@ -1379,7 +1378,6 @@ L0:
         Dim l_Ok As Boolean
         Dim classType As ICAPICOM.icObjectClassType = ICAPICOM.icObjectClassType.icClassInstallBulkSetPipeItem
         Dim instBulkSetPipeItemObj As ICAPICOM.ICObject = New ICAPICOM.ICObject
-        Dim instBulkSetPipeItemCpyObj As Object = New ICAPICOM.ICObject
         Dim pipeItemDetailObj As ICAPICOM.ICObject = New ICAPICOM.ICObject
 
         l_Ok = (instBulkSetPipeItemObj.Open(objectName, ICAPICOM.icObjectClassType.icClassProjectComponent, Proj) <> 0)
@@ -1533,7 +1531,7 @@ L0:
             End If
         End If
         Proj = Nothing
-        Dim terminateResult As Object = Icarus.Terminate()
+        Icarus.Terminate()
         Icarus = Nothing
         ECMMap.Clear()
         ECMMap = Nothing

@@ -152,11 +152,9 @@ Module modCommon
         Dim bFoundSlot As Boolean   ' Flag if slot is found
         szRetVal = ""
         bFoundSlot = False
-        ' The new Slot is replaced by the lookup below. It is Nothing when the object has no such
-        ' slot, and the checks that follow handle that case.
         Dim objSlot As ICAPICOM.Slot
-        objSlot = New ICAPICOM.Slot
-        ' See if this slot is present on this type of object.
+        ' See if this slot is present on this type of object. The slot is Nothing when the object
+        ' has no such slot, and the checks that follow handle that case.
         objSlot = component.ValueWithInheritance(szSlotName)
         ' Only a present, valid text slot yields a value. Numeric, unit and list slots all return
         ' "".
@@ -210,9 +208,6 @@ Module modCommon
         szRetVal = ""
         bFoundSlot = False
         Dim objSlot As ICAPICOM.Slot
-        ' The new Slot is replaced by the lookup below. Unit conversion further down calls objSlot
-        ' whenever the slot was found and szSlotUnit is not empty.
-        objSlot = New ICAPICOM.Slot
         Dim objSlotList As Object
         Dim listItem As Object
         ' See if this slot is present on this type of object.
@@ -260,7 +255,6 @@ Module modCommon
         ' If necessary convert units to desired.
         If bFoundSlot And szSlotUnit <> "" Then
             szSlotValue = objSlot.ValueInUnits(szSlotUnit)
-            szSlotUnit = szSlotUnit
         End If
         If bFoundSlot = True Then
             ' A found slot gives three elements: name, value and unit.
@@ -284,7 +278,6 @@ Module modCommon
         bFoundSlot = False
         ' A fresh object is opened for each call, so no state carries over between calls.
         Dim objIC As ICAPICOM.ICObject = New ICAPICOM.ICObject
-        Dim objSlot As ICAPICOM.Slot = New AspenTech.Interop.AspenIcarus.ICAPICOM.Slot
         If component.IsValid Then
             ' Here bFoundSlot only records that Open succeeded. If the opened object is not valid,
             ' the name is still returned with an empty value.
@@ -304,8 +297,6 @@ Module modCommon
         Else
             getBulkSlotInfo = Split("", ",")
         End If
-        ' Clear local object
-        objSlot = Nothing
     End Function
     Public Function getUnitOperationInfo(ByRef component As ICObject, ByRef szSlotName As String, ByRef szSlotUnit As String) As String()
 
