@@ -590,10 +590,10 @@ L0:
             populateListBox()
 
             strCustomModelFile = dlgCustomModelOpen.SafeFileName
-            Dim we_one_here As Integer
-            For we_one_here = 0 To lbCustomModels.Items.Count - 1
-                If lbCustomModels.Items(we_one_here).ToString = strCustomModelFile Then
-                    lbCustomModels.SelectedIndex = we_one_here
+            Dim i As Integer
+            For i = 0 To lbCustomModels.Items.Count - 1
+                If lbCustomModels.Items(i).ToString = strCustomModelFile Then
+                    lbCustomModels.SelectedIndex = i
                     cmdRun.Enabled = True
                 End If
             Next
