@@ -991,7 +991,7 @@ L0:
                 For Each obj In UnitOpList
                     objName = obj.ObjectName
                     If String.Compare(unitOpName, objName, True) = 0 Then
-                        tMatch = (obj.Open(objName, 405, Sim) <> 0)
+                        tMatch = (obj.Open(objName, ICAPICOM.icObjectClassType.icClassUnitOperation, Sim) <> 0)
                         Exit For
                     End If
                 Next
@@ -1744,7 +1744,7 @@ L0:
             acount = 0
             For Each xarea In iarea
                 xnamearea = xarea.ObjectName
-                op = (xarea.Open(xnamearea, 205, Sim) <> 0)
+                op = (xarea.Open(xnamearea, ICAPICOM.icObjectClassType.icClassFlowsheetArea, Sim) <> 0)
                 If op Then
                     ' The first opened area's unit operations become the base list, and later
                     ' areas are appended to it.
