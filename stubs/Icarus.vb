@@ -335,9 +335,6 @@ Namespace AspenTech.Interop.AspenIcarus.ICAPICOM
     Public Class Slot
         Private ReadOnly node As XmlElement
 
-        Public Sub New()
-        End Sub
-
         Friend Sub New(slot As XmlElement)
             node = slot
         End Sub
